@@ -18,6 +18,7 @@ Imports AspenTech.EDR.Drawing.DrawingExceptions
 
 Partial Public Class ApleExchangerDiagram ' MASTER (shared code), do NOT edit files in Exchanger_Diagram project directory
     Implements IShellZoomable
+    Implements System.ComponentModel.INotifyPropertyChanged
 
     Public Event MouseClick As MouseClickEventHandler
     Public Event ConvertLength As ConvertLengthEventHandler

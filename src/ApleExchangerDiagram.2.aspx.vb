@@ -1,5 +1,0 @@
-Imports AspenTech.EDR.Drawing
-Partial Public Class ApleExchangerDiagram
-    Implements System.ComponentModel.INotifyPropertyChanged
-
-End Class
