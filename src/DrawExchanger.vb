@@ -363,4 +363,126 @@ Module DrawExchanger
 
         End With
     End Sub
+
+    ''' <summary>
+    ''' Draws the exchanger's frame with its nozzles and streams, or one plate when DrawPlateOnly, in
+    ''' millimetres with y up: on the box, or into the DXF file FileName while Drawing.DXF. Left, Top,
+    ''' XSize and YSize give back the logical rectangle that holds the picture. Returns 0 when drawn.
+    ''' </summary>
+    Public Function DrawExchangerDiagram(ByRef Drawing As ATVDrawUtils.EDRDraw, ByRef FileName As String, ByRef Diagram As ApleExchangerDiagram, ByRef Left As Single, ByRef Top As Single, ByRef XSize As Single, ByRef YSize As Single) As Integer
+        Dim x(2) As Single
+        Dim y(2) As Single
+        Dim xx(4) As Single
+        Dim YY(4) As Single
+        Dim Nozzles(4) As Short
+        Dim Spacing As Single
+        Dim GasketToEdgeOfPlate As Single
+        Dim GasketThickness As Short
+        Dim GasketRadius As Single
+        Dim GasketLineOffset As Single
+        Dim NumberOfPlates As Short
+        Dim PlWidth As Single
+        Dim PlateHeight As Single
+        Dim PDiameter As Single
+        Dim SupportWidth As Single
+        Dim FrameWidth As Single
+        Dim LeftEdge As Single
+        Dim Side As Single
+        Dim i As Short
+        Dim Lines() As String
+
+        PDiameter = 1000 * Diagram.PortDiameter
+        If Diagram.DrawPlateOnly Then
+            'The plate: ports HorizontalPortCentreDistance and VerticalPortCentreDistance apart,
+            'the gasket's inner edges PlateWidth apart, so GasketRadius follows from the other two.
+            GasketToEdgeOfPlate = 0.25 * PDiameter
+            GasketThickness = CShort(0.1 * PDiameter)
+            GasketRadius = 500 * (Diagram.PlateWidth - Diagram.HorizontalPortCentreDistance) + 0.5 * GasketThickness
+            GasketLineOffset = GasketToEdgeOfPlate + 0.5 * GasketThickness + GasketRadius
+            x(1) = 0
+            x(2) = 1000 * Diagram.HorizontalPortCentreDistance + 2 * GasketLineOffset
+            y(1) = 0
+            y(2) = 1000 * Diagram.VerticalPortCentreDistance + 2 * GasketLineOffset
+            Spacing = y(2) / 20
+            'The labels reach 4 Spacing above the plate, 3 below and 6 to its right
+            fSize = Math.Max(x(2) + 8 * Spacing, (y(2) + 10 * Spacing) / Diagram.PreferredAspectRatio)
+            fLeft = 0.5 * (x(2) + 6 * Spacing - fSize)
+            fTop = 0.5 * (y(2) + Spacing + fSize * Diagram.PreferredAspectRatio)
+        Else
+            'The frame: the compressed plate pack between the fixed frame plate and the end support.
+            'The nozzles and their labels take 9.5 fortieths of the width on each side of the pack
+            'and its end support; the text block lies under the frame.
+            NumberOfPlates = Diagram.NumberOfChannels(1) + Diagram.NumberOfChannels(2) + 1
+            PlWidth = NumberOfPlates * Diagram.CompressedPlatePitch * 1000
+            PlateHeight = 1000 * Diagram.VerticalPortCentreDistance + 2 * PDiameter
+            SupportWidth = 0.1 * PlateHeight
+            FrameWidth = 0.3 * PlateHeight
+            fSize = Math.Max(4 * Math.Max(PlWidth, FrameWidth + SupportWidth), 2.5 * PlateHeight)
+            Spacing = fSize / 40
+            fLeft = 0
+            fTop = 0.9 * PlateHeight - 0.5 * Spacing + 0.5 * fSize
+        End If
+        Left = fLeft
+        Top = fTop
+        XSize = fSize
+        YSize = -fSize * Diagram.PreferredAspectRatio
+
+        If Drawing.DXF Then
+            Drawing.DXFOpen(FileName)
+        Else
+            Drawing.Draw.Scale(Left, Top, Left + XSize, Top + YSize)
+        End If
+        Drawing.ObjectSelect(Diagram.NewPen)
+        Font50 = Drawing.FontCreate(0.8 * Spacing)
+
+        If Diagram.DrawPlateOnly Then
+            DrawPlate(Drawing, Diagram, x, y, Spacing, GasketToEdgeOfPlate, GasketThickness, GasketRadius)
+        Else
+            DrawFrame(Drawing, Diagram, fSize, PlateHeight, PlWidth, NumberOfPlates, SupportWidth, FrameWidth, Nozzles, PDiameter, False)
+            If Not Diagram.ExchangerOnly Then
+                LeftEdge = 0.5 * fSize - PlWidth
+                For i = 1 To 4
+                    'Nozzles 1 and 4 leave the fixed frame plate to the left, 2 and 3 the pack's
+                    'right end past the end support; 1 and 2 at the upper port, 3 and 4 at the lower.
+                    If i = 1 Or i = 4 Then
+                        Side = -1
+                        xx(1) = LeftEdge
+                        xx(2) = LeftEdge - 2 * Spacing
+                    Else
+                        Side = 1
+                        xx(1) = LeftEdge + PlWidth + SupportWidth
+                        xx(2) = LeftEdge + PlWidth + FrameWidth + SupportWidth + 2 * Spacing
+                    End If
+                    y(1) = If(i <= 2, 1.5 * PlateHeight - PDiameter, 0.5 * PlateHeight + PDiameter)
+                    y(2) = y(1)
+                    YY(1) = y(1) - 0.5 * PDiameter
+                    YY(2) = y(1) + 0.5 * PDiameter
+                    'the flange at the pipe's end, then the stream's arrow
+                    xx(3) = xx(2)
+                    xx(4) = xx(2) + Side * 0.5 * Spacing
+                    YY(3) = y(1) - 0.8 * PDiameter
+                    YY(4) = y(1) + 0.8 * PDiameter
+                    x(1) = Math.Min(xx(4) + Side * Spacing, xx(4) + Side * 7 * Spacing)
+                    x(2) = x(1) + 6 * Spacing
+                    DrawNozzle(Drawing, Diagram, i, Spacing, xx, YY, x, y)
+                Next i
+
+                Lines = {Diagram.Title,
+                    "Number of exchangers: " & Diagram.NumberOfExchangers,
+                    "Passes, stream 1: " & Diagram.NumberOfPasses(1),
+                    "Passes, stream 2: " & Diagram.NumberOfPasses(2),
+                    "Surface area: " & Diagram.SurfaceArea,
+                    "Plate area: " & Diagram.PlateArea,
+                    "Material: " & Diagram.Material,
+                    "Plate thickness: " & WriteLength(Diagram, Diagram.PlateThickness, Diagram.OutputUnits)}
+                Drawing.ObjectSelect(Font50)
+                For i = 0 To 7
+                    Drawing.WriteTextAlign(TA_LEFT, TA_TOP, 0.5 * Spacing, 0.3 * PlateHeight - (2 + i) * Spacing, 0.5 * Spacing, 0.3 * PlateHeight - (2 + i) * Spacing, Lines(i))
+                Next i
+            End If
+        End If
+
+        If Drawing.DXF Then Drawing.DXFClose()
+        DrawExchangerDiagram = 0
+    End Function
 End Module

@@ -168,6 +168,7 @@ Public Class EDRDraw
         Dim Encoder As New PngBitmapEncoder
         Encoder.Frames.Add(BitmapFrame.Create(Draw.RenderPicture()))
         Encoder.Save(Stream)
+        Stream.Position = 0
         Using Graphics As System.Drawing.Graphics = System.Drawing.Graphics.FromHdc(New IntPtr(hdc)), Image As System.Drawing.Image = System.Drawing.Image.FromStream(Stream)
             Graphics.DrawImage(Image, x, y, xSize, ySize)
         End Using
