@@ -128,6 +128,7 @@ Public Class EDRDraw
             Return
         End If
         Dim Size As Double = If(m_Font = 0, SystemFonts.MessageFontSize, m_Font * Math.Abs(Draw.DiagramHeight / Draw.ScaleHeight))
+        If Not Size > 0 Then Return ' a box or a scale of no size shows no text
         Dim Formatted As New FormattedText(Text, Globalization.CultureInfo.CurrentCulture, FlowDirection.LeftToRight, New Typeface("Arial"), Size, Brushes.Black, VisualTreeHelper.GetDpi(Draw).PixelsPerDip)
         Dim Origin As Point = Pixel(x1, y1)
         If hAlign = TA_RIGHT Then Origin.X -= Formatted.Width
