@@ -181,7 +181,6 @@ Partial Public Class ApleExchangerDiagram ' MASTER (shared code), do NOT edit fi
         End If
         RestoreDiagram()
 
-        DisplayExchangerDiagram = 0
     End Function
     Private Sub UserControl_Initialize()
         OldAspectRatio = 1.0F
