@@ -462,7 +462,7 @@ Module DrawExchanger
                     xx(4) = xx(2) + Side * 0.5 * Spacing
                     YY(3) = y(1) - 0.8 * PDiameter
                     YY(4) = y(1) + 0.8 * PDiameter
-                    x(1) = Math.Min(xx(4) + Side * Spacing, xx(4) + Side * 7 * Spacing)
+                    x(1) = If(Side < 0, xx(4) - 7 * Spacing, xx(4) + Spacing)
                     x(2) = x(1) + 6 * Spacing
                     DrawNozzle(Drawing, Diagram, i, Spacing, xx, YY, x, y)
                 Next i
