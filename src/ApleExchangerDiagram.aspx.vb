@@ -571,11 +571,11 @@ Partial Public Class ApleExchangerDiagram ' MASTER (shared code), do NOT edit fi
         Drawing.PrintToDeviceContext(hdcPrint, XStart, yStart, XSize, YSize, hMf, 1.0 / OldAspectRatio)
     End Function
 
-    Friend Function ConvertLength_Renamed(ByRef Length As Single, ByRef OutputUnits As Short) As String
+    Friend Function ConvertLengthToText(ByRef Length As Single, ByRef OutputUnits As Short) As String
         Dim sValue As String
         Dim e As New ConvertLengthEventArgs(Length, OutputUnits, sValue)
         RaiseEvent ConvertLength(Me, e)
-        ConvertLength_Renamed = e.sValue
+        ConvertLengthToText = e.sValue
     End Function
 
 

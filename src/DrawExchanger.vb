@@ -24,7 +24,7 @@ Module DrawExchanger
     Private Const G_UNITS_TEMP As Short = 16
     Private Function WriteLength(ByRef Diagram As ApleExchangerDiagram, ByRef fValuein As Single, ByRef iUnitsOut As Short) As String
         Dim ConvertedText As String
-        ConvertedText = Diagram.ConvertLength_Renamed(fValuein, iUnitsOut)
+        ConvertedText = Diagram.ConvertLengthToText(fValuein, iUnitsOut)
         WriteLength = ConvertedText
     End Function
     Private Sub DrawPlate(ByRef Drawing As ATVDrawUtils.EDRDraw, ByRef Diagram As ApleExchangerDiagram, ByRef x() As Single, ByRef y() As Single, ByRef Spacing As Single, ByRef GasketToEdgeOfPlate As Single, ByRef GasketThickness As Short, ByRef GasketRadius As Single)
