@@ -55,14 +55,14 @@ Module DrawExchanger
             .DrawEllipse(0S, 500 * PortRadius, 500 * PortRadius, 90.0!, 180.0!, x(1) + 500 * PortRadius, y(2) - 500 * PortRadius)
 
             'draw the two rectangles at the ends of the plate denoting the nozzle locations
-            InterX = CType((x(2) - x(1)) / 2 + x(1), Single)
+            InterX = (x(2) - x(1)) / 2 + x(1)
             ' The nozzle boxes are centred on the plate centre line and straddle each plate edge.
             ' Each is 500 by 1000 times PortRadius.
             .DrawBox(InterX - 250 * PortRadius, y(2) - 500 * PortRadius, InterX + 250 * PortRadius, y(2) + 500 * PortRadius)
             .DrawBox(InterX - 250 * PortRadius, y(1) - 500 * PortRadius, InterX + 250 * PortRadius, y(1) + 500 * PortRadius)
 
             'Plot the plate ports
-            GasketLineOffset = CType(GasketToEdgeOfPlate + 0.5 * GasketThickness + GasketRadius, Single)
+            GasketLineOffset = GasketToEdgeOfPlate + 0.5 * GasketThickness + GasketRadius
             .DrawEllipse(0S, 500 * PortRadius, 500 * PortRadius, 0.0!, 360.0!, x(1) + GasketLineOffset, y(1) + GasketLineOffset)
             .DrawEllipse(0S, 500 * PortRadius, 500 * PortRadius, 0.0!, 360.0!, x(1) + GasketLineOffset, y(2) - GasketLineOffset)
             .DrawEllipse(0S, 500 * PortRadius, 500 * PortRadius, 0.0!, 360.0!, x(2) - GasketLineOffset, y(1) + GasketLineOffset)
@@ -73,8 +73,8 @@ Module DrawExchanger
                 ' There are five chevrons one twentieth of the plate height apart, centred two
                 ' thirds of the way from y(1). For example, y(1)=0 and y(2)=1000 give lines at
                 ' about 767, 717, 667, 617 and 567.
-                IncTemp = CType(((y(2) - y(1)) / 20), Single)
-                YStart = CType(2 * (y(2) - y(1)) / 3 + y(1), Single)
+                IncTemp = (y(2) - y(1)) / 20
+                YStart = 2 * (y(2) - y(1)) / 3 + y(1)
                 For i = 0 To 4
                     ToInterY = YStart - (i - 2) * IncTemp
                     ToInterX = InterX
@@ -83,7 +83,7 @@ Module DrawExchanger
                     ' converted to radians. For example, at 30 degrees a run of 400 gives about
                     ' 231. Both halves share this Y because InterX is the midpoint, so each half
                     ' has the same run.
-                    FromInterY = CType(ToInterY - Math.Abs(ToInterX - FromInterX) * Math.Tan((Diagram.ChevronAngle * 3.14159265) / 180), Single)
+                    FromInterY = ToInterY - Math.Abs(ToInterX - FromInterX) * Math.Tan((Diagram.ChevronAngle * 3.14159265) / 180)
                     ' A chevron pair is drawn only when its outer end stays beyond the upper
                     ' ports, past the port centre offset plus the port arc radius. Steep angles
                     ' therefore drop the upper lines first.
@@ -97,11 +97,11 @@ Module DrawExchanger
             ' The gasket pen width scales GasketThickness by the canvas ActualHeight over 8000,
             ' rounded to a Short; thickness 20 on an 800-high canvas gives width 2. It must be
             ' selected before the gasket lines and arcs below.
-            BoldPen = .PenCreate(0S, CType(((GasketThickness / 8000) * .Draw.ActualHeight), Short), RGB(0, 0, 0))
+            BoldPen = .PenCreate(0S, (GasketThickness / 8000) * .Draw.ActualHeight, RGB(0, 0, 0))
             .ObjectSelect(BoldPen)
             'Draw the gasket lines
             Dim FramePortOffset As Single
-            FramePortOffset = CType(GasketToEdgeOfPlate + 0.5 * GasketThickness, Single)
+            FramePortOffset = GasketToEdgeOfPlate + 0.5 * GasketThickness
             .DrawLine(x(1) + FramePortOffset, (y(1) + GasketLineOffset), x(1) + FramePortOffset, (y(2) - GasketLineOffset))
             .DrawLine(x(2) - FramePortOffset, y(1) + GasketLineOffset, x(2) - FramePortOffset, y(2) - GasketLineOffset)
             ' The arcs share the port centres and each stops at a 45 degree point, leaving the gap
@@ -112,25 +112,25 @@ Module DrawExchanger
             .DrawEllipse(0, GasketRadius, GasketRadius, 225.0#, 360.0#, x(2) - GasketLineOffset, y(1) + GasketLineOffset)
 
             'Draw the gasket connection lines
-            FromInterX = x(1) + GasketLineOffset + GasketRadius * Math.Cos(CType(3.14159265 / 4, Double))
-            FromInterY = y(2) - GasketLineOffset + GasketRadius * Math.Sin(CType(3.14159265 / 4, Double))
+            FromInterX = x(1) + GasketLineOffset + GasketRadius * Math.Cos(3.14159265 / 4)
+            FromInterY = y(2) - GasketLineOffset + GasketRadius * Math.Sin(3.14159265 / 4)
             ToInterX = x(2) - FramePortOffset
-            ToInterY = CType(FromInterY - (ToInterX - FromInterX) * Math.Tan(CType(3.14159265 / 4, Double)), Single)
+            ToInterY = FromInterY - (ToInterX - FromInterX) * Math.Tan(3.14159265 / 4)
             .DrawLine(FromInterX, FromInterY, ToInterX, ToInterY)
-            FromInterX = x(1) + GasketLineOffset + GasketRadius * Math.Cos(CType(3.14159265 / 4, Double))
-            FromInterY = y(1) + GasketLineOffset - GasketRadius * Math.Sin(CType(3.14159265 / 4, Double))
+            FromInterX = x(1) + GasketLineOffset + GasketRadius * Math.Cos(3.14159265 / 4)
+            FromInterY = y(1) + GasketLineOffset - GasketRadius * Math.Sin(3.14159265 / 4)
             ToInterX = x(2) - FramePortOffset
-            ToInterY = CType(FromInterY + (ToInterX - FromInterX) * Math.Tan(CType(3.14159265 / 4, Double)), Single)
+            ToInterY = FromInterY + (ToInterX - FromInterX) * Math.Tan(3.14159265 / 4)
             .DrawLine(FromInterX, FromInterY, ToInterX, ToInterY)
-            FromInterX = x(2) - GasketLineOffset - GasketRadius * Math.Cos(CType(3.14159265 / 4, Double))
-            FromInterY = y(2) - GasketLineOffset + GasketRadius * Math.Sin(CType(3.14159265 / 4, Double))
+            FromInterX = x(2) - GasketLineOffset - GasketRadius * Math.Cos(3.14159265 / 4)
+            FromInterY = y(2) - GasketLineOffset + GasketRadius * Math.Sin(3.14159265 / 4)
             ToInterX = InterX
-            ToInterY = CType(FromInterY - (FromInterX - ToInterX) * Math.Tan(CType(3.14159265 / 4, Double)), Single)
+            ToInterY = FromInterY - (FromInterX - ToInterX) * Math.Tan(3.14159265 / 4)
             .DrawLine(FromInterX, FromInterY, ToInterX, ToInterY)
-            FromInterX = x(2) - GasketLineOffset - GasketRadius * Math.Cos(CType(3.14159265 / 4, Double))
-            FromInterY = y(1) + GasketLineOffset - GasketRadius * Math.Sin(CType(3.14159265 / 4, Double))
+            FromInterX = x(2) - GasketLineOffset - GasketRadius * Math.Cos(3.14159265 / 4)
+            FromInterY = y(1) + GasketLineOffset - GasketRadius * Math.Sin(3.14159265 / 4)
             ToInterX = InterX
-            ToInterY = CType(FromInterY + (FromInterX - ToInterX) * Math.Tan(CType(3.14159265 / 4, Double)), Single)
+            ToInterY = FromInterY + (FromInterX - ToInterX) * Math.Tan(3.14159265 / 4)
             .DrawLine(FromInterX, FromInterY, ToInterX, ToInterY)
 
             ' This restores the diagram's normal pen after the gasket lines, so the dimension
@@ -142,9 +142,9 @@ Module DrawExchanger
             'Draw the Horizontal Port Center rectangle
             XX(1) = x(1) + GasketLineOffset
             XX(2) = x(2) - GasketLineOffset
-            YY(1) = CType(y(2) + 1.5 * Spacing, Single)
+            YY(1) = y(2) + 1.5 * Spacing
             YY(2) = YY(1)
-            DrawArrow(Drawing, XX, YY, "both", CType(0.25 * Spacing, Single), CType(0.25 * Spacing, Single))
+            DrawArrow(Drawing, XX, YY, "both", 0.25 * Spacing, 0.25 * Spacing)
             ' An OutputUnits value of 2 selects inches, and any other value selects millimetres.
             ' The distance is in metres, so 0.25 gives "250.0 mm" or "9.843 in".
             If Diagram.OutputUnits <> 2 Then
@@ -162,7 +162,7 @@ Module DrawExchanger
             XX(2) = XX(1)
             YY(1) = y(1) + GasketLineOffset
             YY(2) = y(2) - GasketLineOffset
-            DrawArrow(Drawing, XX, YY, "vertical", CType(0.25 * Spacing, Single), CType(0.25 * Spacing, Single))
+            DrawArrow(Drawing, XX, YY, "vertical", 0.25 * Spacing, 0.25 * Spacing)
             .WriteTextAlign(TA_CENTER, TA_BOTTOM, x(2) + (4 * Spacing), y(2) - y(1) + Spacing, x(2) + (4 * Spacing), y(2) - y(1) + Spacing, "Vertical")
             .WriteTextAlign(TA_CENTER, TA_BOTTOM, x(2) + (4 * Spacing), y(2) - y(1), x(2) + (4 * Spacing), y(2) - y(1), "Port")
             .WriteTextAlign(TA_CENTER, TA_BOTTOM, x(2) + (4 * Spacing), y(2) - y(1) - Spacing, x(2) + (4 * Spacing), y(2) - y(1) - Spacing, "Centres")
@@ -175,9 +175,9 @@ Module DrawExchanger
             'Draw the Plate width rectangle
             XX(1) = x(1) + GasketToEdgeOfPlate + GasketThickness
             XX(2) = x(2) - GasketToEdgeOfPlate - GasketThickness
-            YY(1) = CType(y(1) - 1.5 * Spacing, Single)
+            YY(1) = y(1) - 1.5 * Spacing
             YY(2) = YY(1)
-            DrawArrow(Drawing, XX, YY, "both", CType(0.25 * Spacing, Single), CType(0.25 * Spacing, Single))
+            DrawArrow(Drawing, XX, YY, "both", 0.25 * Spacing, 0.25 * Spacing)
             If Diagram.OutputUnits <> 2 Then
                 .WriteTextAlign(TA_CENTER, TA_TOP, InterX, y(1) - 2 * Spacing, InterX, y(1) - 2 * Spacing, String.Format("{0:F1} mm", (1000 * Diagram.PlateWidth)))
             Else
@@ -226,13 +226,13 @@ Module DrawExchanger
             ' one arrow per match.
             If NozzleNumber = 2 Or NozzleNumber = 3 Then ArrowType = "left" Else ArrowType = "right"
             If Diagram.InletNozzle(1) = NozzleNumber Then
-                DrawFlowDirectionArrow(Drawing, NozzleNumber, x, y, CType(0.25 * Spacing, Single), CType(0.25 * Spacing, Single), ArrowType, "Stream 1", Diagram.InletTemperature(1), Spacing, Diagram.OutputUnits)   'inlet temp
+                DrawFlowDirectionArrow(Drawing, NozzleNumber, x, y, 0.25 * Spacing, 0.25 * Spacing, ArrowType, "Stream 1", Diagram.InletTemperature(1), Spacing, Diagram.OutputUnits)   'inlet temp
             End If
             If Diagram.InletNozzle(2) = NozzleNumber Then
                 NewY(CONNECTION_EDGE_START) = y(NOZZLE_TYPE_INLET)
                 ' Setting both ends to the same Y makes the stream arrow horizontal.
                 NewY(CONNECTION_EDGE_END) = NewY(CONNECTION_EDGE_START)
-                DrawFlowDirectionArrow(Drawing, NozzleNumber, x, NewY, CType(0.25 * Spacing, Single), CType(0.25 * Spacing, Single), ArrowType, "Stream 2", Diagram.InletTemperature(2), Spacing, Diagram.OutputUnits)
+                DrawFlowDirectionArrow(Drawing, NozzleNumber, x, NewY, 0.25 * Spacing, 0.25 * Spacing, ArrowType, "Stream 2", Diagram.InletTemperature(2), Spacing, Diagram.OutputUnits)
             End If
 
             If NozzleNumber = 2 Or NozzleNumber = 3 Then ArrowType = "right" Else ArrowType = "left"
@@ -241,13 +241,13 @@ Module DrawExchanger
             NewY(CONNECTION_EDGE_END) = NewY(CONNECTION_EDGE_START)
 
             If Diagram.OutletNozzle(1) = NozzleNumber Then
-                DrawFlowDirectionArrow(Drawing, NozzleNumber, x, NewY, CType(0.25 * Spacing, Single), CType(0.25 * Spacing, Single), ArrowType, "Stream 1", Diagram.OutletTemperature(1), Spacing, Diagram.OutputUnits)
+                DrawFlowDirectionArrow(Drawing, NozzleNumber, x, NewY, 0.25 * Spacing, 0.25 * Spacing, ArrowType, "Stream 1", Diagram.OutletTemperature(1), Spacing, Diagram.OutputUnits)
             End If
 
             If Diagram.OutletNozzle(2) = NozzleNumber Then
                 NewY(CONNECTION_EDGE_START) = y(NOZZLE_TYPE_INLET)
                 NewY(CONNECTION_EDGE_END) = NewY(CONNECTION_EDGE_START)
-                DrawFlowDirectionArrow(Drawing, NozzleNumber, x, NewY, CType(0.25 * Spacing, Single), CType(0.25 * Spacing, Single), ArrowType, "Stream 2", Diagram.OutletTemperature(2), Spacing, Diagram.OutputUnits)
+                DrawFlowDirectionArrow(Drawing, NozzleNumber, x, NewY, 0.25 * Spacing, 0.25 * Spacing, ArrowType, "Stream 2", Diagram.OutletTemperature(2), Spacing, Diagram.OutputUnits)
             End If
         End With
     End Sub
@@ -288,9 +288,9 @@ Module DrawExchanger
             tTop = 0
         End If
         Dim yTemp As Single
-        yTemp = CType(y(1) + inOut * 0.8 * Spacing, Single)
+        yTemp = y(1) + inOut * 0.8 * Spacing
         Drawing.WriteTextAlign(kk, tTop, ii, yTemp, ii, yTemp, TEMPERATURE)
-        yTemp = CType(y(1) + inOut * 1.8 * Spacing, Single)
+        yTemp = y(1) + inOut * 1.8 * Spacing
         Drawing.WriteTextAlign(kk, tTop, ii, yTemp, ii, yTemp, StreamName)
     End Sub
 
@@ -316,7 +316,7 @@ Module DrawExchanger
             End If
             ' TInc is one fortieth of XYScale and sets the support cap overhang and the dimension
             ' offsets. For example, 1000 gives 25.
-            TInc = CType((XYScale / 40), Single)
+            TInc = XYScale / 40
             .DrawBox(LeftEdge, TopEdge, LeftEdge + SupportWidth, TopEdge + 1.25 * PlateHeight)
             .DrawLine(LeftEdge - TInc, TopEdge - TInc, LeftEdge + TInc + SupportWidth, TopEdge - TInc)
             .DrawLine(LeftEdge - TInc, TopEdge - TInc, LeftEdge, TopEdge)
@@ -396,7 +396,7 @@ Module DrawExchanger
             'The plate: ports HorizontalPortCentreDistance and VerticalPortCentreDistance apart,
             'the gasket's inner edges PlateWidth apart, so GasketRadius follows from the other two.
             GasketToEdgeOfPlate = 0.25 * PDiameter
-            GasketThickness = CShort(0.1 * PDiameter)
+            GasketThickness = 0.1 * PDiameter
             GasketRadius = 500 * (Diagram.PlateWidth - Diagram.HorizontalPortCentreDistance) + 0.5 * GasketThickness
             GasketLineOffset = GasketToEdgeOfPlate + 0.5 * GasketThickness + GasketRadius
             x(1) = 0
