@@ -23,9 +23,7 @@ Module DrawExchanger
     Private Const G_UNITS_LENGTH1 As Short = 10
     Private Const G_UNITS_TEMP As Short = 16
     Private Function WriteLength(ByRef Diagram As ApleExchangerDiagram, ByRef fValuein As Single, ByRef iUnitsOut As Short) As String
-        Dim ConvertedText As String
-        ConvertedText = Diagram.ConvertLengthToText(fValuein, iUnitsOut)
-        WriteLength = ConvertedText
+        WriteLength = Diagram.ConvertLengthToText(fValuein, iUnitsOut)
     End Function
     Private Sub DrawPlate(ByRef Drawing As ATVDrawUtils.EDRDraw, ByRef Diagram As ApleExchangerDiagram, ByRef x() As Single, ByRef y() As Single, ByRef Spacing As Single, ByRef GasketToEdgeOfPlate As Single, ByRef GasketThickness As Short, ByRef GasketRadius As Single)
         Dim InterX As Single
@@ -301,7 +299,6 @@ Module DrawExchanger
         Dim TInc As Single
         Dim x(2) As Single
         Dim y(2) As Single
-        Dim Temp As Single
 
         With Drawing
 
@@ -328,11 +325,9 @@ Module DrawExchanger
             ' The outer frame lines sit half of PDiameter outside the frame box edges at 0.5 and
             ' 1.5 PlateHeight. They run on to the middle of the second support.
             .DrawLine(LeftEdge + SupportWidth, 0.5 * (PlateHeight - PDiameter), LeftEdge + PlWidth + FrameWidth + SupportWidth / 2, 0.5 * (PlateHeight - PDiameter))
-            Temp = PlWidth + SupportWidth
-            .DrawLine(LeftEdge + Temp, 0.5 * PlateHeight, LeftEdge + PlWidth + FrameWidth + SupportWidth / 2, 0.5 * PlateHeight)
+            .DrawLine(LeftEdge + PlWidth + SupportWidth, 0.5 * PlateHeight, LeftEdge + PlWidth + FrameWidth + SupportWidth / 2, 0.5 * PlateHeight)
             .DrawLine(LeftEdge + SupportWidth, 1.5 * PlateHeight + 0.5 * PDiameter, LeftEdge + PlWidth + FrameWidth + SupportWidth / 2, 1.5 * PlateHeight + 0.5 * PDiameter)
-            Temp = PlWidth + SupportWidth
-            .DrawLine(LeftEdge + Temp, 1.5 * PlateHeight, LeftEdge + PlWidth + FrameWidth + SupportWidth / 2, 1.5 * PlateHeight)
+            .DrawLine(LeftEdge + PlWidth + SupportWidth, 1.5 * PlateHeight, LeftEdge + PlWidth + FrameWidth + SupportWidth / 2, 1.5 * PlateHeight)
             TopEdge = 0.3 * PlateHeight
 
             'Plot another plate
