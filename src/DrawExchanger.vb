@@ -279,11 +279,10 @@ Module DrawExchanger
         End If
         Dim tTop As Short
         If inOut = 1 Then
-            ' The values 8 and 0 match TA_BOTTOM and TA_TOP, so each label is anchored on the edge
-            ' facing the arrow.
-            tTop = 8
+            ' Each label is anchored on the edge facing the arrow.
+            tTop = TA_BOTTOM
         Else
-            tTop = 0
+            tTop = TA_TOP
         End If
         Dim yTemp As Single
         yTemp = y(1) + inOut * 0.8 * Spacing
