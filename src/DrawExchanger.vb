@@ -266,16 +266,16 @@ Module DrawExchanger
             inOut = -1
         End If
 
-        Dim kk As Short
-        Dim ii As Single
+        Dim xAlign As Short
+        Dim xText As Single
         ' For nozzles 2 and 3 the text is left-aligned at the arrow's first point, and otherwise
         ' right-aligned at its second point.
         If NozzleNumber = 2 Or NozzleNumber = 3 Then
-            ii = x(1)
-            kk = TA_LEFT
+            xText = x(1)
+            xAlign = TA_LEFT
         Else
-            ii = x(2)
-            kk = TA_RIGHT
+            xText = x(2)
+            xAlign = TA_RIGHT
         End If
         Dim tTop As Short
         If inOut = 1 Then
@@ -286,9 +286,9 @@ Module DrawExchanger
         End If
         Dim yTemp As Single
         yTemp = y(1) + inOut * 0.8 * Spacing
-        Drawing.WriteTextAlign(kk, tTop, ii, yTemp, ii, yTemp, TEMPERATURE)
+        Drawing.WriteTextAlign(xAlign, tTop, xText, yTemp, xText, yTemp, TEMPERATURE)
         yTemp = y(1) + inOut * 1.8 * Spacing
-        Drawing.WriteTextAlign(kk, tTop, ii, yTemp, ii, yTemp, StreamName)
+        Drawing.WriteTextAlign(xAlign, tTop, xText, yTemp, xText, yTemp, StreamName)
     End Sub
 
     Private Sub DrawFrame(ByRef Drawing As ATVDrawUtils.EDRDraw, ByRef Diagram As ApleExchangerDiagram, ByRef XYScale As Single, ByRef PlateHeight As Single, ByRef PlWidth As Single, ByRef NumberOfPlates As Short, ByRef SupportWidth As Single, ByRef FrameWidth As Single, ByRef Nozzles() As Short, ByRef PDiameter As Single, ByRef Square As Boolean)
